@@ -145,11 +145,13 @@ Public Class clsIniFile
        ByVal lpFileName As String) As Integer
 
     'INIファイル情報書き込み用(文字型)
+    ' lpString is passed as LPStr because Mono's marshaling of a Declare's String fails on Nothing,
+    ' which must reach the API as NULL to remove the key.
     Private Declare Function WritePrivateProfileString Lib "KERNEL32.DLL" _
        Alias "WritePrivateProfileStringA" _
        (ByVal lpAppName As String, _
        ByVal lpKeyName As String, _
-       ByVal lpString As String, _
+       <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpString As String, _
        ByVal lpFileName As String) As Integer
 
     '――――――――――――――――――――――――――――――――――――――――
