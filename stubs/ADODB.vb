@@ -8,8 +8,8 @@ Namespace ADODB
 
     Public Class Connection
         Public Property ConnectionString As String = ""
-        Friend mSqlite As SqliteConnection
-        Friend mTransaction As SqliteTransaction
+        Private mSqlite As SqliteConnection
+        Private mTransaction As SqliteTransaction
 
         ' Gives the file named by "Data Source=" with its backslashes read as path separators.
         Friend Shared Function DataSourcePath(ByVal strConnect As String) As String

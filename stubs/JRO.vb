@@ -10,14 +10,16 @@ Namespace JRO
         Public Sub CompactDatabase(ByVal SourceConnection As String, ByVal Destconnection As String)
             Dim strDestination As String = ADODB.Connection.DataSourcePath(Destconnection)
             If System.IO.File.Exists(strDestination) Then Throw New System.IO.IOException("The destination database already exists.")
-            Using objSource As New SqliteConnection("Data Source=" & ADODB.Connection.DataSourcePath(SourceConnection) & ";FailIfMissing=True")
-                objSource.Open()
-                Using cmd As SqliteCommand = objSource.CreateCommand()
-                    cmd.CommandText = "VACUUM INTO @destination"
+            Dim objSource As New ADODB.Connection With {.ConnectionString = SourceConnection}
+            objSource.Open()
+            Try
+                Using cmd As SqliteCommand = objSource.CreateCommand("VACUUM INTO @destination")
                     cmd.Parameters.AddWithValue("@destination", strDestination)
                     cmd.ExecuteNonQuery()
                 End Using
-            End Using
+            Finally
+                objSource.Close()
+            End Try
         End Sub
     End Class
 

@@ -122,8 +122,8 @@ int GetPrivateProfileStringA(const char *section, const char *key, const char *d
         }
     }
     if (size <= 0) length = 0;
-    else if (length > (size_t)size - 1) length = size - 1;
-    if (size > 0) {
+    else {
+        if (length > (size_t)size - 1) length = size - 1;
         memcpy(buffer, value, length);
         buffer[length] = '\0';
     }
@@ -138,28 +138,21 @@ int WritePrivateProfileStringA(const char *section, const char *key, const char 
 {
     ini_lines ini = read_lines(file);
     int end, header = find_section(&ini, section, &end), line = find_key(&ini, header, end, key);
-    char *path = path_of(file), *entry = NULL;
-    FILE *fp;
-    int i;
-    if (value != NULL) {
-        entry = malloc(strlen(key) + strlen(value) + 2);
-        sprintf(entry, "%s=%s", key, value);
-    }
-    fp = fopen(path, "wb");
+    int at = line >= 0 ? line : end, i;   /* the line that the new entry goes before */
+    char *path = path_of(file);
+    FILE *fp = fopen(path, "wb");
+    int written = fp != NULL;
     free(path);
-    if (fp != NULL) {
-        if (header >= 0 && line < 0)   /* the new key follows the section's last non-blank line */
-            while (end - 1 > header && *skip_spaces(ini.line[end - 1]) == '\0') end--;
-        for (i = 0; i < ini.count; i++) {
-            if (i == end && line < 0 && entry != NULL) fprintf(fp, "%s\r\n", entry);
-            if (i != line) fprintf(fp, "%s\r\n", ini.line[i]);
-            else if (entry != NULL) fprintf(fp, "%s\r\n", entry);
+    if (header >= 0 && line < 0)   /* a new key follows the section's last non-blank line */
+        while (at - 1 > header && *skip_spaces(ini.line[at - 1]) == '\0') at--;
+    for (i = 0; written && i <= ini.count; i++) {
+        if (i == at && value != NULL) {
+            if (header < 0) fprintf(fp, "[%s]\r\n", section);
+            fprintf(fp, "%s=%s\r\n", key, value);
         }
-        if (header < 0 && entry != NULL) fprintf(fp, "[%s]\r\n", section);
-        if (end == ini.count && line < 0 && entry != NULL) fprintf(fp, "%s\r\n", entry);
-        fclose(fp);
+        if (i < ini.count && i != line) fprintf(fp, "%s\r\n", ini.line[i]);
     }
-    free(entry);
+    if (written) fclose(fp);
     free_lines(&ini);
-    return fp != NULL;
+    return written;
 }
