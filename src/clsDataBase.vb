@@ -84,6 +84,9 @@ Public Class clsDataBase
             'COMMIT TRANSACTION
             If mTransaction Then
                 mConnection.CommitTrans()
+                ' Cleared only when CommitTrans succeeds, so a later Rollback can still end the
+                ' transaction.
+                mTransaction = False
                 Return True
             Else
                 Return False
@@ -92,10 +95,6 @@ Public Class clsDataBase
             'CHECK ERROR
             clsLog.Write("E", "Commit ERROR!!")
             Return False
-        Finally
-            ' The flag is cleared even when CommitTrans fails, so a later Rollback call returns
-            ' False without touching the connection.
-            mTransaction = False
         End Try
     End Function
 
@@ -235,6 +234,7 @@ Public Class clsDataBase
                 intVal = 0
 
             End If
+            rs.Close()
             Return True
 
         Catch ex As Exception
@@ -265,6 +265,7 @@ Public Class clsDataBase
                 intVal = 0
 
             End If
+            rs.Close()
             Return True
 
         Catch ex As Exception
@@ -295,6 +296,7 @@ Public Class clsDataBase
                 strVal = ""
 
             End If
+            rs.Close()
             Return True
 
         Catch ex As Exception

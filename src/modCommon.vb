@@ -242,7 +242,12 @@ Module modCommon
         Dim byBuff() As Byte = System.Text.Encoding.GetEncoding("Shift_JIS").GetBytes(stTarget)
         ' -1 means "to the end": MidB("ABCDE", 2) gives "BCDE".
         If iByteSize = -1 Then iByteSize = byBuff.Length - iStart + 1
-        Return System.Text.Encoding.GetEncoding("Shift_JIS").GetString(byBuff, iStart - 1, iByteSize)
+        ' The decoder holds back a character that the cut splits, and Chr(0) takes its place, which
+        ' fncStringCut looks for. Example: MidB("Aあい", 1, 4) gives "Aあ" & Chr(0).
+        Dim chBuff(iByteSize) As Char
+        Dim intLen As Integer = System.Text.Encoding.GetEncoding("Shift_JIS").GetDecoder().GetChars(byBuff, iStart - 1, iByteSize, chBuff, 0, False)
+        MidB = New String(chBuff, 0, intLen)
+        If LenB(MidB) < iByteSize Then MidB &= vbNullChar
     End Function
 
     '****************************************************************

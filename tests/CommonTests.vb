@@ -26,6 +26,9 @@ Public Class CommonTests
         Assert.Equal("ABC  ", modCommon.fncStringCut("ABC", 5, True))
         Assert.Equal("ABC", modCommon.fncStringCut("ABC", 5))
         Assert.Equal("あい", modCommon.fncStringCut("あいう", 4, True))
+        ' A cut that splits a full-width character drops it, and padding puts one space there.
+        Assert.Equal("Aあ", modCommon.fncStringCut("Aあい", 4))
+        Assert.Equal("Aあ ", modCommon.fncStringCut("Aあい", 4, True))
 
         Assert.Equal("ABC", modCommon.LeftB("ABCDE", 3))
         Assert.Equal("BC", modCommon.MidB("ABCDE", 2, 2))
