@@ -65,12 +65,12 @@ static size_t trimmed_length(const char *s, size_t n)
     return n;
 }
 
-/* The name of a "[name]" line matches section without regard to case. */
 static int is_header(const char *line)
 {
     return *skip_spaces(line) == '[';
 }
 
+/* The name of a "[name]" line matches section without regard to case. */
 static int is_section(const char *line, const char *section)
 {
     const char *name = skip_spaces(skip_spaces(line) + 1), *close;
