@@ -3,7 +3,7 @@
 
 Public Class CommonTests
 
-    ' Job 2: only the prefix's first character is logged, and each call appends to the day's file.
+    ' Only the prefix's first character is logged, and each call appends to the day's file.
     <Fact>
     Public Sub LogWriteAppendsToTheDaysFile()
         Using folder As New TempAppFolder()
@@ -16,7 +16,7 @@ Public Class CommonTests
         End Using
     End Sub
 
-    ' Job 11: the module's number and text rules as their comments state them.
+    ' The module's number and text rules as their comments state them.
     <Fact>
     Public Sub TextAndNumberRules()
         Assert.Equal(2.35, modCommon.fncRound(2.345, 2))
@@ -47,7 +47,7 @@ Public Class CommonTests
         Assert.Equal({"ABC", ""}, {strColorCd, strRealCarCd})
     End Sub
 
-    ' Job 12: ClearGrid empties the cells and keeps the grid's shape; the cursor toggles.
+    ' ClearGrid empties the cells and keeps the grid's shape; the cursor toggles.
     <Fact>
     Public Sub GridAndCursorHelpers()
         Using grid As New DataGridView()

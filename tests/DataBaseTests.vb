@@ -17,7 +17,6 @@ Public Class DataBaseTests
         folder.Dispose()
     End Sub
 
-    ' Job 5
     <Fact>
     Public Sub OpensClosesAndTellsItsFile()
         Assert.Equal(folder.Path & "\test.mdb", db.Name())
@@ -32,7 +31,6 @@ Public Class DataBaseTests
         Assert.False(File.Exists(IO.Path.Combine(folder.Path, "missing.mdb")))
     End Sub
 
-    ' Job 6
     <Fact>
     Public Sub GetDataTableFillsTheRows()
         Dim table As New DataTable()
@@ -47,7 +45,6 @@ Public Class DataBaseTests
         Assert.False(db.GetDataTable2("SELECT nothing FROM nowhere", New DataTable()))
     End Sub
 
-    ' Job 7
     <Fact>
     Public Sub ExecuteNonQueryCountsTheChangedRows()
         Dim count As Integer = -1
@@ -59,7 +56,6 @@ Public Class DataBaseTests
         Assert.False(db.ExecuteNonQuery("UPDATE nowhere SET x = 1"))
     End Sub
 
-    ' Job 8
     <Fact>
     Public Sub ExecuteScalarReadsOneValue()
         Dim intVal As Integer = -1
@@ -84,7 +80,6 @@ Public Class DataBaseTests
         Assert.False(db.ExecuteScalar("SELECT nothing FROM nowhere", strVal))
     End Sub
 
-    ' Job 9
     <Fact>
     Public Sub TransactionsCommitAndRollBack()
         Dim count As Integer
@@ -105,7 +100,6 @@ Public Class DataBaseTests
         Assert.Equal(2, count)
     End Sub
 
-    ' Job 10
     <Fact>
     Public Sub CompactDatabaseKeepsTheData()
         modCommon.gLocalDB = db

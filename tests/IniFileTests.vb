@@ -1,6 +1,6 @@
 Public Class IniFileTests
 
-    ' Job 1: the updater, started as the larger program starts it, logs its arguments, writes the
+    ' The updater, started as the larger program starts it, logs its arguments, writes the
     ' connection string into the INI and closes by itself.
     <Fact>
     Public Sub UpdaterLogsItsArgumentsAndWritesTheConnectionString()
@@ -25,7 +25,7 @@ Public Class IniFileTests
         End Using
     End Sub
 
-    ' Jobs 3 and 4: what the INI helpers write, they read back, with the defaults as documented.
+    ' What the INI helpers write, they read back, with the defaults as documented.
     <Fact>
     Public Sub WrittenSettingsReadBackWithTheirDefaults()
         Using folder As New TempAppFolder()
