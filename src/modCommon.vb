@@ -375,7 +375,7 @@ Module modCommon
 
 #Region "データベースの圧縮"
     Public Sub CompactDatabase()
-        Dim AdoxCatalog As JRO.JetEngine
+        Dim objJetEngine As JRO.JetEngine
         Dim strSourceCon As String
         Dim strDestiCon As String
         ' The database is closed first because compaction needs the file free.
@@ -383,10 +383,10 @@ Module modCommon
         ' Compacts into "<name>.tmp", deletes the original, then renames the copy. Any error is
         ' swallowed, and the database is reopened in every case.
         Try
-            AdoxCatalog = New JRO.JetEngine
+            objJetEngine = New JRO.JetEngine
             strSourceCon = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & gLocalDB.Name & ";" & C_MDBPASS_STR
             strDestiCon = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & gLocalDB.Name & ".tmp" & ";" & C_MDBPASS_STR
-            AdoxCatalog.CompactDatabase(strSourceCon, strDestiCon)
+            objJetEngine.CompactDatabase(strSourceCon, strDestiCon)
             Kill(gLocalDB.Name)
             System.IO.File.Move(gLocalDB.Name & ".tmp", gLocalDB.Name)
         Catch ex As Exception
