@@ -368,7 +368,6 @@ Public Class clsIniFile
     Public Shared Sub WriteString(ByVal Section As String, ByVal Key As String, ByVal Value As String)
 
 
-        Dim sValue As String
         Dim sIniName As String
 
         'INIファイルパス生成
@@ -376,10 +375,8 @@ Public Class clsIniFile
 
         ' The API creates the file and the section when they are absent. Passing Nothing as Value
         ' deletes the key.
-        sValue = Value
-
         '処理
-        WritePrivateProfileString(Section, Key, sValue, sIniName)
+        WritePrivateProfileString(Section, Key, Value, sIniName)
 
     End Sub
 
